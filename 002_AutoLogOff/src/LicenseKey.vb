@@ -26,6 +26,10 @@ Public Class LicenseKeyExpiredException
 
 End Class
 
+Public Enum LicenseKeyType
+    Basic
+End Enum
+
 Public Class LicenseKey
     Implements IDisposable
 
@@ -36,6 +40,18 @@ Public Class LicenseKey
 
     Private Shared bHelper As Byte()
 
+    ''' <summary>
+    ''' Base24 holds the 24 characters a key is written in. bHelper, indexed by AscW(c) - AscW("-"c),
+    ''' holds for each of them the value that Helper_Encode turns back into its place in Base24, and
+    ''' 0, an invalid character, for every other one.
+    ''' </summary>
+    Shared Sub New()
+        Base24 = "BCDFGHJKMPQRTVWXY2346789".ToCharArray()
+        ReDim bHelper(&HFFFF - AscW("-"c))
+        For v As Int32 = 0 To Base24.Length - 1
+            bHelper(AscW(Base24(v)) - AscW("-"c)) = CByte((v + 7) Mod 24 + 1)
+        Next
+    End Sub
 
     Private m_Key As String = String.Empty
     Private m_Expires As System.DateTime = System.DateTime.Now
