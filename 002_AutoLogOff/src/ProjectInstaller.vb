@@ -145,7 +145,7 @@ Imports System.Configuration
 #End Region
 
 #Region "Log all the events for auto logoff service"
-    Private Sub AddToLog(ByVal logText As String)
+    Friend Shared Sub AddToLog(ByVal logText As String)
         Dim logPath As String = AppDomain.CurrentDomain.BaseDirectory & "Log.txt" 'path of the log file 
 
         Dim tw As TextWriterTraceListener
