@@ -40,7 +40,7 @@ Public Class AutoLogOffService
         Try
             Dim doc As New Xml.XmlDocument
             doc.XmlResolver = Nothing
-            doc.Load(AppDomain.CurrentDomain.BaseDirectory & "UserDetails.xml")
+            doc.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UserDetails.xml"))
 
             Using key As LicenseKey = LicenseKey.FromString(Helper.Unscramble(doc.SelectSingleNode("/Settings/Licence").InnerText))
                 If Not key.IsValid Then Throw New LicenseKeyInvalidException()

@@ -146,7 +146,7 @@ Imports System.Configuration
 
 #Region "Log all the events for auto logoff service"
     Friend Shared Sub AddToLog(ByVal logText As String)
-        Dim logPath As String = AppDomain.CurrentDomain.BaseDirectory & "Log.txt" 'path of the log file 
+        Dim logPath As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Log.txt") 'path of the log file 
 
         Dim tw As TextWriterTraceListener
 

@@ -13,7 +13,7 @@ Public Class ServiceConfiguration
     ''' unrestricted accounts alone. With no settings file nothing changes.
     ''' </summary>
     Public Sub ReConfiguration()
-        Dim filePath As String = AppDomain.CurrentDomain.BaseDirectory & "UserDetails.xml"
+        Dim filePath As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UserDetails.xml")
         If Not IO.File.Exists(filePath) Then Return
 
         Dim doc As New Xml.XmlDocument
