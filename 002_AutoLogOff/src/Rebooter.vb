@@ -45,7 +45,7 @@ Module Rebooter
         tp.Count = 1
         tp.a = 0
         tp.Attr = SE_PRIVILEGE_ENABLED
-        retb = LookupPrivilegeValue(Nothing, SE_SHUTDOWN_NAME, tp.a) 'get the LUID for our "SeShutdownPrivilege"
+        retb = LookupPrivilegeValue("", SE_SHUTDOWN_NAME, tp.a) 'get the LUID for our "SeShutdownPrivilege"
         retb = AdjustTokenPrivileges(hlen, False, tp, 0, IntPtr.Zero, IntPtr.Zero) 'adjust process token privileges to add permission to shutdown
         ExitWindows = ExitWindowsEx(ExitType, 0)
     End Function
