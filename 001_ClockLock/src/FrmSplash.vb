@@ -6,7 +6,8 @@ Public Class FrmSplash
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
-        lblTitle.Text = String.Format("{0} {1}", My.Application.Info.ProductName, My.Application.Info.Version.ToString(2))
+        Dim program As Reflection.AssemblyName = GetType(FrmSplash).Assembly.GetName()
+        lblTitle.Text = String.Format("{0} {1}", program.Name, program.Version.ToString(2))
     End Sub
 
 End Class

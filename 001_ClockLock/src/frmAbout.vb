@@ -6,7 +6,8 @@ Public Class frmAbout
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
-        lblProduct.Text = String.Format("{0}, version {1}", My.Application.Info.ProductName, My.Application.Info.Version)
+        Dim program As Reflection.AssemblyName = GetType(frmAbout).Assembly.GetName()
+        lblProduct.Text = String.Format("{0}, version {1}", program.Name, program.Version)
     End Sub
 
 End Class
