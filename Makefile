@@ -4,8 +4,6 @@ BUILD := $(CURDIR)/build
 TESTBIN := $(CURDIR)/tests/bin
 RUNNER := $(or $(NUGET_PACKAGES),$(HOME)/.nuget/packages)/xunit.runner.console/2.9.3/tools/net48
 NATIVE := advapi32 netapi32 user32 kernel32
-# Where the programs find the stand-ins, and Mono's registry for them.
-export MONO_IOMAP := all
 
 .PHONY: all test run service clean
 
