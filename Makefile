@@ -5,7 +5,7 @@ TESTBIN := $(CURDIR)/tests/bin
 RUNNER := $(or $(NUGET_PACKAGES),$(HOME)/.nuget/packages)/xunit.runner.console/2.9.3/tools/net48
 NATIVE := advapi32 netapi32 user32 kernel32
 
-.PHONY: all test run service clean
+.PHONY: all test run service
 
 all: $(NATIVE:%=$(BUILD)/lib%.so)
 	dotnet build -nologo -v q 002_AutoLogOff/src/AutoLogOff.vbproj
@@ -32,5 +32,3 @@ run: all
 service: all
 	cd $(BUILD) && LD_LIBRARY_PATH=$(BUILD) mono-service -l:$(BUILD)/AutoLogOff.exe.lock -d:$(BUILD) $(BUILD)/AutoLogOff.exe
 
-clean:
-	rm -rf build tests/bin */src/bin */src/obj stubs/*/bin stubs/*/obj tests/obj

@@ -56,6 +56,10 @@ Public Class LsaPoliciesTests
 
         Assert.Throws(Of ArgumentException)(Sub() LSAPolicies.LsaPolicies.LockComputerClock(New StringCollection From {Other}, "NoSuchRight", ""))
         Assert.Equal({Current}, Holders())
+
+        ' A grant that fails (Mono cannot pass a missing name) rolls the change back.
+        Assert.ThrowsAny(Of Exception)(Sub() LSAPolicies.LsaPolicies.LockComputerClock(New StringCollection From {Other, Nothing}, ClockRight, ""))
+        Assert.Equal({Current}, Holders())
     End Sub
 
     <Fact>

@@ -63,7 +63,7 @@ Namespace System.ServiceProcess
             Get
                 Dim stat As String = "/proc/" & ServicePid() & "/stat"
                 ' The third field of stat is the process state; Z is a process that has ended.
-                If ServicePid() > 0 AndAlso File.Exists(stat) AndAlso File.ReadAllText(stat).Split(")"c)(1).Trim()(0) <> "Z"c Then
+                If File.Exists(stat) AndAlso File.ReadAllText(stat).Split(")"c)(1).Trim()(0) <> "Z"c Then
                     Return ServiceControllerStatus.Running
                 End If
                 Return ServiceControllerStatus.Stopped
