@@ -184,10 +184,10 @@ Public Class ClockLockTests
         Environment.SetEnvironmentVariable("SCM_SERVICES", IO.Path.Combine(Folder, "AutoLogOff.exe"))
         Dim form As FrmMain = ShownMain()
         Assert.Equal("Stopped", form.lblStatus.Text)
-        form.btnControlService.PerformClick()
+        Assert.Empty(Dialogs.Answer(Sub() form.btnControlService.PerformClick()))
         Assert.Equal("Running", form.lblStatus.Text)
         Assert.Equal("Stop ClockLock Service", form.mnuToggleService.Text)
-        form.mnuToggleService.PerformClick()
+        Assert.Empty(Dialogs.Answer(Sub() form.mnuToggleService.PerformClick()))
         Assert.Equal("Stopped", form.lblStatus.Text)
     End Sub
 
