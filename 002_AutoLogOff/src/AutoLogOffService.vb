@@ -68,8 +68,8 @@ Public Class AutoLogOffService
     ''' </summary>
     Private Shared Function InteractiveUserName() As String
         Using searcher As New ManagementObjectSearcher("SELECT UserName FROM Win32_ComputerSystem")
-            For Each system As ManagementObject In searcher.Get()
-                Dim name As String = CStr(system("UserName"))
+            For Each computer As ManagementObject In searcher.Get()
+                Dim name As String = CStr(computer("UserName"))
                 If name Is Nothing Then Return Nothing
                 Return name.Substring(name.IndexOf("\") + 1)
             Next
