@@ -6,7 +6,7 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
 
-Namespace System.ServiceProcess
+Namespace Global.System.ServiceProcess
 
     Public Enum ServiceControllerStatus
         Stopped = 1
