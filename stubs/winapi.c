@@ -169,20 +169,31 @@ static void narrow(const LSA_UNICODE_STRING *s, char *out, size_t size) {
     out[n] = 0;
 }
 
-static int ends_with(const char *s, const char *suffix) {
-    size_t a = strlen(s), b = strlen(suffix);
-    return a >= b && strcmp(s + a - b, suffix) == 0;
-}
+/* The privileges and logon rights that Windows knows; their names are matched without regard to case. */
+static const char *const knownRights[] = {
+    "SeAssignPrimaryTokenPrivilege", "SeAuditPrivilege", "SeBackupPrivilege", "SeChangeNotifyPrivilege",
+    "SeCreateGlobalPrivilege", "SeCreatePagefilePrivilege", "SeCreatePermanentPrivilege",
+    "SeCreateSymbolicLinkPrivilege", "SeCreateTokenPrivilege", "SeDebugPrivilege",
+    "SeDelegateSessionUserImpersonatePrivilege", "SeEnableDelegationPrivilege", "SeImpersonatePrivilege",
+    "SeIncreaseBasePriorityPrivilege", "SeIncreaseQuotaPrivilege", "SeIncreaseWorkingSetPrivilege",
+    "SeLoadDriverPrivilege", "SeLockMemoryPrivilege", "SeMachineAccountPrivilege", "SeManageVolumePrivilege",
+    "SeProfileSingleProcessPrivilege", "SeRelabelPrivilege", "SeRemoteShutdownPrivilege", "SeRestorePrivilege",
+    "SeSecurityPrivilege", "SeShutdownPrivilege", "SeSyncAgentPrivilege", "SeSystemEnvironmentPrivilege",
+    "SeSystemProfilePrivilege", "SeSystemtimePrivilege", "SeTakeOwnershipPrivilege", "SeTcbPrivilege",
+    "SeTimeZonePrivilege", "SeTrustedCredManAccessPrivilege", "SeUndockPrivilege",
+    "SeBatchLogonRight", "SeDenyBatchLogonRight", "SeDenyInteractiveLogonRight", "SeDenyNetworkLogonRight",
+    "SeDenyRemoteInteractiveLogonRight", "SeDenyServiceLogonRight", "SeInteractiveLogonRight",
+    "SeNetworkLogonRight", "SeRemoteInteractiveLogonRight", "SeServiceLogonRight"};
 
-/* A right is named "Se...Privilege" or "Se...Right". */
 static int all_rights_known(const LSA_UNICODE_STRING *rights, int count) {
     char name[128];
     int i;
+    size_t k;
     for (i = 0; i < count; i++) {
         narrow(&rights[i], name, sizeof name);
-        if (strncmp(name, "Se", 2) != 0 || !(ends_with(name, "Privilege") || ends_with(name, "Right")) ||
-            strlen(name) <= 2 + strlen("Right"))
-            return 0;
+        for (k = 0; k < sizeof knownRights / sizeof knownRights[0] && strcasecmp(name, knownRights[k]) != 0; k++)
+            ;
+        if (k == sizeof knownRights / sizeof knownRights[0]) return 0;
     }
     return 1;
 }
