@@ -1,14 +1,15 @@
-# Builds ClockLock, AutoLogOff, their libraries and the native Windows API stand-in into build/,
+# Builds ClockLock, AutoLogOff, their libraries, the LSAPolicies example and the native Windows API stand-in into build/,
 # and runs the tests from tests/bin. See README.md.
 BUILD := $(CURDIR)/build
 TESTBIN := $(CURDIR)/tests/bin
 RUNNER := $(or $(NUGET_PACKAGES),$(HOME)/.nuget/packages)/xunit.runner.console/2.9.3/tools/net48
 NATIVE := advapi32 netapi32 user32 kernel32
 
-.PHONY: all test run service
+.PHONY: all test run service example
 
 all: $(NATIVE:%=$(BUILD)/lib%.so)
 	dotnet build -nologo -v q 002_AutoLogOff/src/AutoLogOff.vbproj
+	dotnet build -nologo -v q examples/LsaPolicies/LsaPoliciesExample.vbproj
 
 $(BUILD)/lib%.so: stubs/winapi.c
 	mkdir -p $(BUILD)
@@ -32,3 +33,7 @@ run: all
 service: all
 	cd $(BUILD) && LD_LIBRARY_PATH=$(BUILD) mono-service -l:$(BUILD)/AutoLogOff.exe.lock -d:$(BUILD) $(BUILD)/AutoLogOff.exe
 
+
+# The LSAPolicies library's example, as root: make example ARGS="SeSystemtimePrivilege daemon bin"
+example: all
+	cd $(BUILD) && LD_LIBRARY_PATH=$(BUILD) mono LsaPoliciesExample.exe $(ARGS)
