@@ -1,5 +1,5 @@
-# Builds ClockLock, AutoLogOff, their libraries, the LSAPolicies example and the native Windows API stand-in into build/,
-# and runs the tests from tests/bin. See README.md.
+# Builds ClockLock, AutoLogOff, their libraries, LSAPolicies' example and the native Windows API
+# stand-in into build/, and runs the tests from tests/bin. See README.md.
 BUILD := $(CURDIR)/build
 TESTBIN := $(CURDIR)/tests/bin
 RUNNER := $(or $(NUGET_PACKAGES),$(HOME)/.nuget/packages)/xunit.runner.console/2.9.3/tools/net48
@@ -32,7 +32,6 @@ run: all
 # The AutoLogOff service under mono-service, with the lock file that ClockLock's stand-in reads.
 service: all
 	cd $(BUILD) && LD_LIBRARY_PATH=$(BUILD) mono-service -l:$(BUILD)/AutoLogOff.exe.lock -d:$(BUILD) $(BUILD)/AutoLogOff.exe
-
 
 # The LSAPolicies library's example, as root: make example ARGS="SeSystemtimePrivilege daemon bin"
 example: all
