@@ -185,15 +185,19 @@ static const char *const knownRights[] = {
     "SeDenyRemoteInteractiveLogonRight", "SeDenyServiceLogonRight", "SeInteractiveLogonRight",
     "SeNetworkLogonRight", "SeRemoteInteractiveLogonRight", "SeServiceLogonRight"};
 
+static int right_known(const char *name) {
+    size_t k;
+    for (k = 0; k < sizeof knownRights / sizeof knownRights[0]; k++)
+        if (strcasecmp(name, knownRights[k]) == 0) return 1;
+    return 0;
+}
+
 static int all_rights_known(const LSA_UNICODE_STRING *rights, int count) {
     char name[128];
     int i;
-    size_t k;
     for (i = 0; i < count; i++) {
         narrow(&rights[i], name, sizeof name);
-        for (k = 0; k < sizeof knownRights / sizeof knownRights[0] && strcasecmp(name, knownRights[k]) != 0; k++)
-            ;
-        if (k == sizeof knownRights / sizeof knownRights[0]) return 0;
+        if (!right_known(name)) return 0;
     }
     return 1;
 }
