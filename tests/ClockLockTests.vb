@@ -82,6 +82,35 @@ Public Class ClockLockTests
             Assert.Equal("07:15", form.dtpFrom1.Value.ToString("HH:mm"))
             Assert.Equal("21:45", form.dtpTo1.Value.ToString("HH:mm"))
         End Using
+
+        ' A Start that does not parse still leaves the restricted accounts checked.
+        Dim settings As New Xml.XmlDocument
+        settings.Load(SettingsFile)
+        settings.SelectSingleNode("/Settings/Start").InnerText = Helper.Scramble("no time")
+        settings.Save(SettingsFile)
+        Using form As New FrmMain
+            Assert.True(form.checkedListBox1.GetItemChecked(IndexOf(form, OtherAccount)))
+            Assert.False(form.checkedListBox1.GetItemChecked(IndexOf(form, CurrentAccount)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFailedSaveSaysSoAndKeepsSaveEnabled()
+        SaveSettings()
+        Dim settings As String = IO.File.ReadAllText(SettingsFile)
+        ' A folder in the temporary file's place makes writing it fail.
+        Dim blocker As String = IO.Path.Combine(Folder, "UserDetails_Temp.xml")
+        IO.Directory.CreateDirectory(blocker)
+        Try
+            Using form As New FrmMain
+                form.checkedListBox1.SetItemChecked(IndexOf(form, OtherAccount), True)
+                Assert.StartsWith("Exception while saving settings: ", Assert.Single(Dialogs.Answer(Sub() form.mnuSave.PerformClick(), DialogResult.OK)))
+                Assert.True(form.btnApply.Enabled)
+            End Using
+        Finally
+            IO.Directory.Delete(blocker)
+        End Try
+        Assert.Equal(settings, IO.File.ReadAllText(SettingsFile))
     End Sub
 
     <Fact>

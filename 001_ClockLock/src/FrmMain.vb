@@ -76,16 +76,20 @@ Public Class FrmMain
                 End If
             End While
 
-            xmlTxtReader.Close()
-
-            'Step Three: Check the restricted users, leave the unrestricted ones unchecked.
-            For i As Int32 = 0 To checkedListBox1.Items.Count - 1
-                ' A checked item means restricted, so only accounts marked 1 are left unchecked.
-                checkedListBox1.SetItemChecked(i, IIf(UserList.Item(i) = 1, False, True))
-            Next
-
+        Catch ex As IO.FileNotFoundException
+            ' With no settings file yet, every account stays unchecked.
+            Exit Sub
         Catch ex As Exception
+        Finally
+            If xmlTxtReader IsNot Nothing Then xmlTxtReader.Close()
         End Try
+
+        'Step Three: Check the restricted users, leave the unrestricted ones unchecked. This runs
+        ' also when reading the settings failed partway, with the accounts read until then.
+        For i As Int32 = 0 To checkedListBox1.Items.Count - 1
+            ' A checked item means restricted, so only accounts marked 1 are left unchecked.
+            checkedListBox1.SetItemChecked(i, IIf(UserList.Item(i) = 1, False, True))
+        Next
     End Sub
 
     Public Shared Sub UnlockFiles()
@@ -183,6 +187,8 @@ Public Class FrmMain
             IO.File.Move(strTemporaryXmlFilePath, strFinalXmlFilePath)
 
         Catch ex As Exception
+            MessageBox.Show("Exception while saving settings: " & ex.Message, "Saving", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            btnApply.Enabled = True
         End Try
 
         ' Runs even when saving failed, so the files are hidden again either way.
@@ -238,8 +244,9 @@ Public Class FrmMain
     End Sub
 
     Private Sub mnuSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSave.Click
-        Save()
+        ' Disabled first, so that a failed Save can enable it again.
         btnApply.Enabled = False
+        Save()
     End Sub
 
     Private Sub FrmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
