@@ -25,6 +25,8 @@ Public Class LsaPolicies
         Dim sid As NtSid = New NtSid(ComputerName, UserName)
 
         If Not sid.IsSID Then
+            hLSA.Dispose()
+            sid.Dispose()
         Else
 
             Try
@@ -67,6 +69,8 @@ Public Class LsaPolicies
         Dim sid As NtSid = New NtSid(ComputerName, UserName)
 
         If Not sid.IsSID Then
+            hLSA.Dispose()
+            sid.Dispose()
         Else
             Dim entriesRead As IntPtr = IntPtr.Zero
             Dim IsPrivilegeEnabled = False
@@ -179,6 +183,8 @@ Public Class LsaPolicies
         Dim sid As NtSid = New NtSid(ComputerName, UserName)
 
         If Not sid.IsSID Then
+            hLSA.Dispose()
+            sid.Dispose()
         Else
             Try
                 Dim rights = New LsaHelpers.LSA_UNICODE_STRING(0) {}
