@@ -386,6 +386,10 @@ int OpenProcessToken(void *process, int access, void **token) {
     return 1;
 }
 
+int CloseHandle(void *handle) {
+    return handle != NULL;
+}
+
 int LookupPrivilegeValue(const char *host, const char *name, int64_t *luid) {
     (void)host; (void)name;
     *luid = 19; /* SeShutdownPrivilege */

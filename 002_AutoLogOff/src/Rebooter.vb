@@ -24,6 +24,7 @@ Module Rebooter
     Declare Auto Function LookupPrivilegeValue Lib "advapi32.dll" (ByVal host As String, ByVal name As String, ByRef pluid As Int64) As Boolean
     Declare Function AdjustTokenPrivileges Lib "advapi32.dll" (ByVal htok As IntPtr, ByVal disall As Boolean, ByRef newst As Luid, ByVal len As Int32, ByVal prev As IntPtr, ByVal relen As IntPtr) As Boolean
     Declare Function ExitWindowsEx Lib "user32.dll" (ByVal flg As Int32, ByVal rea As Int32) As Int32
+    Declare Function CloseHandle Lib "kernel32.dll" (ByVal h As IntPtr) As Boolean
 
     Const SE_PRIVILEGE_ENABLED As Int32 = 2
     Const TOKEN_QUERY As Int32 = 8
@@ -48,6 +49,7 @@ Module Rebooter
         retb = LookupPrivilegeValue("", SE_SHUTDOWN_NAME, tp.a) 'get the LUID for our "SeShutdownPrivilege"
         retb = AdjustTokenPrivileges(hlen, False, tp, 0, IntPtr.Zero, IntPtr.Zero) 'adjust process token privileges to add permission to shutdown
         ExitWindows = ExitWindowsEx(ExitType, 0)
+        CloseHandle(hlen) 'release the token handle opened above
     End Function
 
     Public Sub ShutdownComputer()
