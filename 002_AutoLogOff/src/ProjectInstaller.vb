@@ -121,6 +121,7 @@ Imports System.Configuration
                     'start the service
                     service.Start()
                 End If
+                service.Dispose()
             Next
         Catch ex As Exception
             AddToLog("Start autologoff windows service failure! " + ex.Message.ToString)
@@ -137,6 +138,7 @@ Imports System.Configuration
                     'stop the service
                     service.Stop()
                 End If
+                service.Dispose()
             Next
         Catch ex As Exception
             AddToLog("Stop autologoff windows service failure!" + ex.Message.ToString)

@@ -19,6 +19,7 @@ Namespace Global.System.ServiceProcess
     End Enum
 
     Public Class ServiceController
+        Inherits System.ComponentModel.Component
 
         Private Const SIGTERM As Integer = 15
 
