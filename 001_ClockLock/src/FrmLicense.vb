@@ -20,7 +20,7 @@ Public Class FrmLicense
 
     Private strKey As String
     Private keyChanged As Boolean = False
-    Private strIsReadOnly As Boolean
+    Private isReadOnly As Boolean
 
 #End Region
 
@@ -42,10 +42,10 @@ Public Class FrmLicense
 
     Public Property IsKeyReadOnly() As Boolean
         Get
-            Return strIsReadOnly
+            Return isReadOnly
         End Get
         Set(ByVal Value As Boolean)
-            strIsReadOnly = Value
+            isReadOnly = Value
         End Set
     End Property
 
@@ -101,7 +101,6 @@ Public Class FrmLicense
                 'save the license in the settings file
                 Dim strFile As String = AppDomain.CurrentDomain.BaseDirectory + "UserDetails.xml"
 
-                Dim found As Boolean = False
                 ' Create a new instance of XmlDocument 
                 Dim document As XmlDocument = New XmlDocument()
 

@@ -25,7 +25,7 @@ Public Class FrmMain
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
-        Dim TmpCurUserGroup As Int32
+        Dim itemIndex As Int32
         Dim xmlTxtReader As Xml.XmlTextReader
         ' Keys are list indexes and a value of 1 marks the account as unrestricted. A missing key
         ' compares as not equal to 1, so that account is treated as restricted.
@@ -40,11 +40,11 @@ Public Class FrmMain
             ' An account the list already holds, by the list's own equality test, is not added
             ' again.
             If checkedListBox1.Items.IndexOf(U) = -1 Then
-                TmpCurUserGroup = checkedListBox1.Items.Add(U)
+                itemIndex = checkedListBox1.Items.Add(U)
                 ' During install the current account is marked unrestricted and Save is enabled,
                 ' so the first close writes a settings file.
                 If PermitCurrentAccount AndAlso CurrentUserName = U.Name Then
-                    UserList.Item(TmpCurUserGroup) = 1
+                    UserList.Item(itemIndex) = 1
                     btnApply.Enabled = True
                 End If
             End If
@@ -63,8 +63,8 @@ Public Class FrmMain
                     Select Case xmlTxtReader.LocalName
                         Case "UnrestrictedUser"
                             Dim TempSID As String = xmlTxtReader.ReadElementString
-                            TmpCurUserGroup = GetItemIndex(TempSID)
-                            If TmpCurUserGroup <> -1 Then UserList.Item(TmpCurUserGroup) = 1
+                            itemIndex = GetItemIndex(TempSID)
+                            If itemIndex <> -1 Then UserList.Item(itemIndex) = 1
                         Case "Start"
                             ' Start and End are stored scrambled in the short-time format. Parsing
                             ' uses the current culture, so the file must be read under the culture
@@ -403,7 +403,7 @@ Public Class FrmMain
         Dim filePath As String
         Dim Found As Boolean
 
-        CurrentSID = CStr(ServiceConfigurationController.Win32API.FromName(GetUserAccountName))
+        CurrentSID = ServiceConfigurationController.Win32API.FromName(GetUserAccountName)
         filePath = AppDomain.CurrentDomain.BaseDirectory & "UserDetails.xml"
         Found = False
 
@@ -453,7 +453,7 @@ Public Class FrmMain
 
     Private Shared Function GetUserAccountName() As String
         Dim strUser As String
-        Dim i As Object
+        Dim i As Int32
         AppDomain.CurrentDomain.SetPrincipalPolicy(PrincipalPolicy.WindowsPrincipal)
         Dim oCurPrincipal As WindowsPrincipal = CType(System.Threading.Thread.CurrentPrincipal, WindowsPrincipal)
         strUser = oCurPrincipal.Identity.Name
@@ -474,36 +474,32 @@ Public Class FrmMain
         Dim upperLimit As DateTime = CDate(endTime)
         Dim currentTime As DateTime = CDate(Now.ToShortTimeString)
 
-        Dim sl1 As Boolean = False, sl0 As Boolean = False, sg1 As Boolean = False
-        Dim el1 As Boolean = False, el0 As Boolean = False, eg1 As Boolean = False
-        Dim ul1 As Boolean = False, ul0 As Boolean = False, ug1 As Boolean = False
+        Dim beforeStart As Boolean = False, afterStart As Boolean = False
+        Dim beforeEnd As Boolean = False, afterEnd As Boolean = False
+        Dim startAfterEnd As Boolean = False
 
-        If DateTime.Compare(currentTime, lowerLimit) > 0 Then sg1 = True
-        If DateTime.Compare(currentTime, lowerLimit) = 0 Then sl0 = True
-        If DateTime.Compare(currentTime, lowerLimit) < 0 Then sl1 = True
+        If DateTime.Compare(currentTime, lowerLimit) > 0 Then afterStart = True
+        If DateTime.Compare(currentTime, lowerLimit) < 0 Then beforeStart = True
 
-        If DateTime.Compare(currentTime, upperLimit) > 0 Then eg1 = True
-        If DateTime.Compare(currentTime, upperLimit) = 0 Then el0 = True
-        If DateTime.Compare(currentTime, upperLimit) < 0 Then el1 = True
+        If DateTime.Compare(currentTime, upperLimit) > 0 Then afterEnd = True
+        If DateTime.Compare(currentTime, upperLimit) < 0 Then beforeEnd = True
 
-        If DateTime.Compare(lowerLimit, upperLimit) > 0 Then ug1 = True
-        If DateTime.Compare(lowerLimit, upperLimit) = 0 Then ul0 = True
-        If DateTime.Compare(lowerLimit, upperLimit) < 0 Then ul1 = True
+        If DateTime.Compare(lowerLimit, upperLimit) > 0 Then startAfterEnd = True
 
 
         ' The first two branches cover a wrapping window (start after end). The later ones cover a
         ' normal window.
-        If sg1 And eg1 And ug1 Then
+        If afterStart And afterEnd And startAfterEnd Then
             Return True
-        ElseIf sl1 And el1 And ug1 Then
+        ElseIf beforeStart And beforeEnd And startAfterEnd Then
             Return True
-        ElseIf sl1 And el1 Then
+        ElseIf beforeStart And beforeEnd Then
             Return False
-        ElseIf sg1 And eg1 Then
+        ElseIf afterStart And afterEnd Then
             Return False
-        ElseIf sl1 And eg1 Then
+        ElseIf beforeStart And afterEnd Then
             Return False
-        ElseIf sg1 And el1 Then
+        ElseIf afterStart And beforeEnd Then
             Return True
         End If
 
@@ -559,7 +555,7 @@ Public Class FrmMain
     ''' <summary>
     ''' Toggles the start/stop of the windows service.
     ''' </summary>
-    Private Sub mnuStartService_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuToggleService.Click
+    Private Sub mnuToggleService_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuToggleService.Click
         btnControlService.PerformClick()
     End Sub
 
@@ -595,7 +591,7 @@ Public Class FrmMain
                 End If
             Next
         Catch ex As Exception
-            MessageBox.Show("Start ClockLock windows service failure!" & vbCrLf & ex.Message.ToString, "Start service error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("Start ClockLock windows service failure!" & vbCrLf & ex.Message, "Start service error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             UpdateStatus("Could not be started!")
         End Try
     End Sub
@@ -621,7 +617,7 @@ Public Class FrmMain
                 End If
             Next
         Catch ex As Exception
-            MessageBox.Show("Start ClockLock windows service failure!" & vbCrLf & ex.Message.ToString, "Start service error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("Start ClockLock windows service failure!" & vbCrLf & ex.Message, "Start service error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             UpdateStatus("Could not be stopped!")
         End Try
     End Sub
