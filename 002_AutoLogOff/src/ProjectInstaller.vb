@@ -62,14 +62,14 @@ Imports System.Configuration
 
     Private Sub ServiceInstaller1_Committed(ByVal sender As System.Object, ByVal e As System.Configuration.Install.InstallEventArgs) Handles ServiceInstaller1.Committed
         'Start auto logoff service
-        Dim ParValue As String
+        Dim description As String
         Dim regKey As Microsoft.Win32.RegistryKey
         Try
-            ParValue = "The purpose of this windows service is to limit the access of restricted user to the system."
+            description = "The purpose of this windows service is to limit the access of restricted user to the system."
             regKey = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Services\AutoLogOff\")
             If (Not IsNothing(regKey)) Then
                 regKey.SetValue("Type", 272)
-                regKey.SetValue("Description", ParValue)
+                regKey.SetValue("Description", description)
                 regKey.Close()
             End If
             AddToLog("Start Service")
@@ -82,12 +82,12 @@ Imports System.Configuration
     End Sub
 
     'reconfiguration the configuration services
-    Private Sub ServiceInstaller1_AfterUninstall(ByVal sender As System.Object, ByVal e As System.Configuration.Install.InstallEventArgs) Handles ServiceInstaller1.AfterInstall
+    Private Sub ServiceInstaller1_AfterInstall(ByVal sender As System.Object, ByVal e As System.Configuration.Install.InstallEventArgs) Handles ServiceInstaller1.AfterInstall
         Try
             Dim configuration As New ServiceConfigurationController.ServiceConfiguration()
             configuration.ReConfiguration()
         Catch ex As Exception
-            AddToLog("Configuration service :" + ex.Message.ToString)
+            AddToLog("Configuration service :" + ex.Message)
         End Try
 
     End Sub
@@ -124,7 +124,7 @@ Imports System.Configuration
                 service.Dispose()
             Next
         Catch ex As Exception
-            AddToLog("Start autologoff windows service failure! " + ex.Message.ToString)
+            AddToLog("Start autologoff windows service failure! " + ex.Message)
         End Try
 
     End Sub
@@ -141,7 +141,7 @@ Imports System.Configuration
                 service.Dispose()
             Next
         Catch ex As Exception
-            AddToLog("Stop autologoff windows service failure!" + ex.Message.ToString)
+            AddToLog("Stop autologoff windows service failure!" + ex.Message)
         End Try
     End Sub
 #End Region

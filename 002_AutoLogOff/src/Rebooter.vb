@@ -16,13 +16,13 @@ Module Rebooter
     End Function
 
     Declare Auto Function OpenProcessToken Lib "advapi32.dll" (ByVal h As IntPtr, ByVal acc As Int32, ByRef phtok As IntPtr) As Boolean
-    <StructLayout(LayoutKind.Sequential, Pack:=1)> Public Structure Luid
+    <StructLayout(LayoutKind.Sequential, Pack:=1)> Public Structure TokenPrivileges
         Dim Count As Int32
-        Dim a As Int64
+        Dim Luid As Int64
         Dim Attr As Int32
     End Structure
     Declare Auto Function LookupPrivilegeValue Lib "advapi32.dll" (ByVal host As String, ByVal name As String, ByRef pluid As Int64) As Boolean
-    Declare Function AdjustTokenPrivileges Lib "advapi32.dll" (ByVal htok As IntPtr, ByVal disall As Boolean, ByRef newst As Luid, ByVal len As Int32, ByVal prev As IntPtr, ByVal relen As IntPtr) As Boolean
+    Declare Function AdjustTokenPrivileges Lib "advapi32.dll" (ByVal htok As IntPtr, ByVal disall As Boolean, ByRef newst As TokenPrivileges, ByVal len As Int32, ByVal prev As IntPtr, ByVal relen As IntPtr) As Boolean
     Declare Function ExitWindowsEx Lib "user32.dll" (ByVal flg As Int32, ByVal rea As Int32) As Int32
     Declare Function CloseHandle Lib "kernel32.dll" (ByVal h As IntPtr) As Boolean
 
@@ -38,18 +38,18 @@ Module Rebooter
     Const EWX_FORCEIFHUNG As Int32 = &H10
     Public Function ExitWindows(ByVal ExitType As Int32) As Int32
         Dim hdl As IntPtr
-        Dim hlen As IntPtr = IntPtr.Zero
-        Dim tp As Luid
+        Dim hToken As IntPtr = IntPtr.Zero
+        Dim tp As TokenPrivileges
         Dim retb As Boolean
         hdl = GetCurrentProcess() 'get a handle to current process for identity
-        retb = OpenProcessToken(hdl, (TOKEN_ADJUST_PRIVILEGES Or TOKEN_QUERY), hlen) 'get the handle of token with permissions to make shutdown call
+        retb = OpenProcessToken(hdl, (TOKEN_ADJUST_PRIVILEGES Or TOKEN_QUERY), hToken) 'get the handle of token with permissions to make shutdown call
         tp.Count = 1
-        tp.a = 0
+        tp.Luid = 0
         tp.Attr = SE_PRIVILEGE_ENABLED
-        retb = LookupPrivilegeValue("", SE_SHUTDOWN_NAME, tp.a) 'get the LUID for our "SeShutdownPrivilege"
-        retb = AdjustTokenPrivileges(hlen, False, tp, 0, IntPtr.Zero, IntPtr.Zero) 'adjust process token privileges to add permission to shutdown
+        retb = LookupPrivilegeValue("", SE_SHUTDOWN_NAME, tp.Luid) 'get the LUID for our "SeShutdownPrivilege"
+        retb = AdjustTokenPrivileges(hToken, False, tp, 0, IntPtr.Zero, IntPtr.Zero) 'adjust process token privileges to add permission to shutdown
         ExitWindows = ExitWindowsEx(ExitType, 0)
-        CloseHandle(hlen) 'release the token handle opened above
+        CloseHandle(hToken) 'release the token handle opened above
     End Function
 
     Public Sub ShutdownComputer()
