@@ -21,12 +21,12 @@ Friend Class LsaHelpers
             objectAttributes.SecurityDescriptor = IntPtr.Zero
             objectAttributes.SecurityQualityOfService = IntPtr.Zero
 
-            Dim error0 = 0
+            Dim errorCode = 0
 
             ' A Nothing or empty name passes a null array, which opens the policy on the local
             ' computer.
             If computerName Is Nothing OrElse computerName.Length = 0 Then
-                error0 = LsaOpenPolicy(Nothing, objectAttributes, access, policy)
+                errorCode = LsaOpenPolicy(Nothing, objectAttributes, access, policy)
             Else
 
                 ' A one-element array marshals as a pointer to a single LSA_UNICODE_STRING,
@@ -34,7 +34,7 @@ Friend Class LsaHelpers
                 Dim names = New LSA_UNICODE_STRING(0) {}
 
                 names(0) = MakeStr(computerName.ToString)
-                error0 = LsaOpenPolicy(names, objectAttributes, access, policy)
+                errorCode = LsaOpenPolicy(names, objectAttributes, access, policy)
                 ' The string is freed before the status is checked, so a failed open does not
                 ' leak it.
                 FreeStr(names(0))
@@ -42,9 +42,9 @@ Friend Class LsaHelpers
 
             ' The call returns an NTSTATUS. Only its Win32 translation is compared, and zero
             ' means the handle is open.
-            If LsaNtStatusToWinError(error0) <> 0 Then
+            If LsaNtStatusToWinError(errorCode) <> 0 Then
 
-                Throw New Win32Exception(LsaNtStatusToWinError(error0))
+                Throw New Win32Exception(LsaNtStatusToWinError(errorCode))
             End If
         End Sub
 
@@ -246,17 +246,17 @@ Friend Class LsaHelpers
 
     ''' <summary>
     ''' This allocates unmanaged memory. Each result must be passed to FreeStr exactly once, and
-    ''' PrefName must not be Nothing.
+    ''' value must not be Nothing.
     ''' </summary>
     <System.Security.Permissions.FileIOPermission(Security.Permissions.SecurityAction.LinkDemand, Unrestricted:=True)> _
-    Friend Shared Function MakeStr(ByVal PrefName As String) As LSA_UNICODE_STRING
+    Friend Shared Function MakeStr(ByVal value As String) As LSA_UNICODE_STRING
         Dim Str As New LSA_UNICODE_STRING
-        Str.Buffer = Marshal.StringToCoTaskMemUni(PrefName)
+        Str.Buffer = Marshal.StringToCoTaskMemUni(value)
         ' Length excludes the terminating null and MaximumLength includes it. For example, 19
         ' characters give 38 and 40. A name longer than 16382 characters overflows Int16 and
         ' throws OverflowException.
-        Str.Length = Convert.ToInt16(PrefName.Length * UnicodeEncoding.CharSize)
-        Str.MaximumLength = Convert.ToInt16((PrefName.Length + 1) * UnicodeEncoding.CharSize)
+        Str.Length = Convert.ToInt16(value.Length * UnicodeEncoding.CharSize)
+        Str.MaximumLength = Convert.ToInt16((value.Length + 1) * UnicodeEncoding.CharSize)
         Return Str
     End Function
 

@@ -34,21 +34,21 @@ Public Class LsaPolicies
 
                 rights(0) = LsaHelpers.MakeStr(PrivilegeName)
 
-                Dim error0 = LsaHelpers.LsaAddAccountRights(hLSA.PolicyHandle, sid.Sid, rights, 1)
+                Dim errorCode = LsaHelpers.LsaAddAccountRights(hLSA.PolicyHandle, sid.Sid, rights, 1)
                 ' The string is freed before the status is checked, so a failing call does not
                 ' leak it.
                 LsaHelpers.FreeStr(rights(0))
 
-                error0 = LsaHelpers.LsaNtStatusToWinError(error0)
+                errorCode = LsaHelpers.LsaNtStatusToWinError(errorCode)
 
-                Select Case error0
+                Select Case errorCode
                     Case 0
                     Case 1313
                         Throw New ArgumentException("The privilege name is invalid or not supported in this edition of Windows")
                     Case 5
                         Throw New UnauthorizedAccessException("Could not enumerate account rights")
                     Case Else
-                        Throw New Win32Exception(error0)
+                        Throw New Win32Exception(errorCode)
                 End Select
             Finally
                 ' Both handles are released whether the grant succeeds or throws.
@@ -76,13 +76,13 @@ Public Class LsaPolicies
             Dim IsPrivilegeEnabled = False
 
             Try
-                Dim error0 = 0
+                Dim errorCode = 0
                 Dim count = 0
 
-                error0 = LsaHelpers.LsaEnumerateAccountRights(hLSA.PolicyHandle, sid.Sid, entriesRead, count)
-                error0 = LsaHelpers.LsaNtStatusToWinError(error0)
+                errorCode = LsaHelpers.LsaEnumerateAccountRights(hLSA.PolicyHandle, sid.Sid, entriesRead, count)
+                errorCode = LsaHelpers.LsaNtStatusToWinError(errorCode)
 
-                Select Case error0
+                Select Case errorCode
                     ' Code 2 means the account has no rights record, so it is treated as holding
                     ' nothing.
                     Case 0, 2
@@ -91,7 +91,7 @@ Public Class LsaPolicies
                     Case 1313
                         Throw New ArgumentException("The privilege name is invalid or not supported in this edition of Windows")
                     Case Else
-                        Throw New Win32Exception(error0)
+                        Throw New Win32Exception(errorCode)
                 End Select
 
                 For x = 0 To count - 1
@@ -125,19 +125,19 @@ Public Class LsaPolicies
         Dim rightsEnumHandle As IntPtr
 
         Try
-            Dim NTSidInfo As New System.Collections.Specialized.StringCollection
+            Dim holderNames As New System.Collections.Specialized.StringCollection
             Dim entriesRead As Integer
-            Dim error0 As Integer
+            Dim errorCode As Integer
             Dim right As LsaHelpers.LSA_UNICODE_STRING
 
             right = LsaHelpers.MakeStr(PrivilegeName)
             entriesRead = 0
-            error0 = LsaHelpers.LsaEnumerateAccountsWithUserRight(hLSA.PolicyHandle, right, rightsEnumHandle, entriesRead)
+            errorCode = LsaHelpers.LsaEnumerateAccountsWithUserRight(hLSA.PolicyHandle, right, rightsEnumHandle, entriesRead)
 
             LsaHelpers.FreeStr(right)
-            error0 = LsaHelpers.LsaNtStatusToWinError(error0)
+            errorCode = LsaHelpers.LsaNtStatusToWinError(errorCode)
 
-            Select Case error0
+            Select Case errorCode
                 Case 0
                 ' Code 259 means no account holds the right. entriesRead stays zero, so an empty
                 ' collection is returned.
@@ -147,26 +147,26 @@ Public Class LsaPolicies
                 Case 1313
                     Throw New ArgumentException("The privilege name is invalid or not supported in this edition of Windows")
                 Case Else
-                    Throw New Win32Exception(error0)
+                    Throw New Win32Exception(errorCode)
             End Select
 
             For x = 0 To entriesRead - 1
                 Dim data = rightsEnumHandle.ToInt64() + x * Marshal.SizeOf(GetType(LsaHelpers.LSA_ENUMERATION_INFORMATION))
-                Dim pLuid As IntPtr = New IntPtr(data)
-                Dim SidInformation As LsaHelpers.LSA_ENUMERATION_INFORMATION = CType(Marshal.PtrToStructure(pLuid, GetType(LsaHelpers.LSA_ENUMERATION_INFORMATION)), LsaHelpers.LSA_ENUMERATION_INFORMATION)
+                Dim pEntry As IntPtr = New IntPtr(data)
+                Dim SidInformation As LsaHelpers.LSA_ENUMERATION_INFORMATION = CType(Marshal.PtrToStructure(pEntry, GetType(LsaHelpers.LSA_ENUMERATION_INFORMATION)), LsaHelpers.LSA_ENUMERATION_INFORMATION)
                 ' NtSid copies the SID into its own memory, so the name lookup does not depend on
                 ' the enumeration buffer that is freed below.
                 Dim ThisUserSid As New NtSid(ComputerName, SidInformation.Sid)
 
                 Try
-                    NTSidInfo.Add(ThisUserSid.Name)
+                    holderNames.Add(ThisUserSid.Name)
                 Finally
                     ThisUserSid.Dispose()
                 End Try
             Next
             ' Assigning to the function name sets the return value, and the Finally block still
             ' runs afterwards.
-            WhosGotThisPrivilege = NTSidInfo
+            WhosGotThisPrivilege = holderNames
         Finally
             LsaHelpers.LsaFreeMemory(rightsEnumHandle)
             hLSA.Dispose()
@@ -190,12 +190,12 @@ Public Class LsaPolicies
                 Dim rights = New LsaHelpers.LSA_UNICODE_STRING(0) {}
 
                 rights(0) = LsaHelpers.MakeStr(PrivilegeName)
-                Dim error0 = LsaHelpers.LsaRemoveAccountRights(hLSA.PolicyHandle, sid.Sid, False, rights, 1)
+                Dim errorCode = LsaHelpers.LsaRemoveAccountRights(hLSA.PolicyHandle, sid.Sid, False, rights, 1)
 
                 LsaHelpers.FreeStr(rights(0))
-                error0 = LsaHelpers.LsaNtStatusToWinError(error0)
+                errorCode = LsaHelpers.LsaNtStatusToWinError(errorCode)
 
-                Select Case error0
+                Select Case errorCode
                     Case 0
                     ' Code 2 means the account holds no rights, so removing the privilege again is
                     ' not an error.
@@ -205,7 +205,7 @@ Public Class LsaPolicies
                     Case 1313
                         Throw New ArgumentException("The privilege name is invalid or not supported in this edition of Windows")
                     Case Else
-                        Throw New Win32Exception(error0)
+                        Throw New Win32Exception(errorCode)
                 End Select
             Finally
                 sid.Dispose()

@@ -14,18 +14,18 @@ Private internalSid As IntPtr
 ''' This is False when the lookup failed. The Sid pointer may still be allocated, and Name stays
 ''' Nothing.
 ''' </summary>
-Private intIsSID As Boolean = False
+Private isSID_ As Boolean = False
 
 Public ReadOnly Property IsSID() As Boolean
     Get
-        Return intIsSID
+        Return isSID_
     End Get
 End Property
 
 <System.Security.Permissions.FileIOPermission(Security.Permissions.SecurityAction.LinkDemand, Unrestricted:=True)> _
 Friend Sub New(ByVal computerName As String, ByVal userName As String)
-    Dim UnsignedNameLen As UInt32
-    Dim UnsignedSidLen As UInt32
+    Dim domainNameLen As UInt32
+    Dim sidLen As UInt32
 
     Dim sComputerName As StringBuilder
 
@@ -33,29 +33,29 @@ Friend Sub New(ByVal computerName As String, ByVal userName As String)
     ' computer.
     If computerName Is Nothing OrElse computerName = "" Then sComputerName = Nothing Else sComputerName = New StringBuilder(computerName)
 
-    UnsignedNameLen = Convert.ToUInt32(0)
-    UnsignedSidLen = Convert.ToUInt32(0)
+    domainNameLen = Convert.ToUInt32(0)
+    sidLen = Convert.ToUInt32(0)
 
     ' Make a preliminary call to LookupAccountName() to get the sizes
     ' of the buffers used to receive the SID and domain name
     Dim eUse As LsaHelpers.SID_NAME_USE = LsaHelpers.SID_NAME_USE.SidTypeUnknown
 
-    LsaHelpers.LookupAccountName(sComputerName, userName, IntPtr.Zero, UnsignedSidLen, Nothing, UnsignedNameLen, eUse)
+    LsaHelpers.LookupAccountName(sComputerName, userName, IntPtr.Zero, sidLen, Nothing, domainNameLen, eUse)
 
     ' Allocate memory for the SID
 
-    internalSid = Marshal.AllocCoTaskMem(Convert.ToInt32(UnsignedSidLen))
+    internalSid = Marshal.AllocCoTaskMem(Convert.ToInt32(sidLen))
 
 
     ' Allocate memory for Domain Name
 
-    Dim domainName As StringBuilder = New StringBuilder(Convert.ToInt32(UnsignedNameLen))
+    Dim domainName As StringBuilder = New StringBuilder(Convert.ToInt32(domainNameLen))
 
     ' Call LookupAccountName()
-    If Not (LsaHelpers.LookupAccountName(sComputerName, userName, internalSid, UnsignedSidLen, domainName, UnsignedNameLen, eUse)) Then
-        intIsSID = False
+    If Not (LsaHelpers.LookupAccountName(sComputerName, userName, internalSid, sidLen, domainName, domainNameLen, eUse)) Then
+        isSID_ = False
     Else
-        intIsSID = True
+        isSID_ = True
         name_ = userName
     End If
 
@@ -63,15 +63,15 @@ End Sub
 
 <System.Security.Permissions.FileIOPermission(Security.Permissions.SecurityAction.LinkDemand, Unrestricted:=True)> _
 Friend Sub New(ByVal computerName As String, ByVal SidRaw As IntPtr)
-    Dim UnsignedNameLen As UInt32
-    Dim UnsignedSidLen As UInt32
+    Dim domainNameLen As UInt32
+    Dim userNameLen As UInt32
 
     Dim sComputerName As StringBuilder
 
     If computerName Is Nothing OrElse computerName = "" Then sComputerName = Nothing Else sComputerName = New StringBuilder(computerName)
 
-    UnsignedNameLen = Convert.ToUInt32(0)
-    UnsignedSidLen = Convert.ToUInt32(0)
+    domainNameLen = Convert.ToUInt32(0)
+    userNameLen = Convert.ToUInt32(0)
 
     Dim eUse As LsaHelpers.SID_NAME_USE = LsaHelpers.SID_NAME_USE.SidTypeUnknown
 
@@ -89,20 +89,18 @@ Friend Sub New(ByVal computerName As String, ByVal SidRaw As IntPtr)
 
     ' Make a preliminary call to LookupAccountSid() to get the sizes
     ' of the buffers used to receive the account name and domain name
-    LsaHelpers.LookupAccountSid(sComputerName, Me.internalSid, Nothing, UnsignedSidLen, Nothing, UnsignedNameLen, eUse)
+    LsaHelpers.LookupAccountSid(sComputerName, Me.internalSid, Nothing, userNameLen, Nothing, domainNameLen, eUse)
 
-    ' In this constructor UnsignedSidLen carries the account-name length in characters, and
-    ' UnsignedNameLen carries the domain-name length.
-    Dim userName As StringBuilder = New StringBuilder(Convert.ToInt32(UnsignedSidLen))
+    Dim userName As StringBuilder = New StringBuilder(Convert.ToInt32(userNameLen))
 
     ' Allocate memory for Domain Name
-    Dim domainName As StringBuilder = New StringBuilder(Convert.ToInt32(UnsignedNameLen))
+    Dim domainName As StringBuilder = New StringBuilder(Convert.ToInt32(domainNameLen))
 
     ' Call LookupAccountSid()
-    If Not (LsaHelpers.LookupAccountSid(sComputerName, Me.internalSid, userName, UnsignedSidLen, domainName, UnsignedNameLen, eUse)) Then
-        Me.intIsSID = False
+    If Not (LsaHelpers.LookupAccountSid(sComputerName, Me.internalSid, userName, userNameLen, domainName, domainNameLen, eUse)) Then
+        Me.isSID_ = False
     Else
-        Me.intIsSID = True
+        Me.isSID_ = True
         name_ = String.Format("{0}\{1}", domainName, userName)
     End If
 End Sub
