@@ -8,7 +8,7 @@ NATIVE := advapi32 netapi32 user32 kernel32
 .PHONY: all test run service example
 
 all: $(NATIVE:%=$(BUILD)/lib%.so)
-	dotnet build -nologo -v q 002_AutoLogOff/src/AutoLogOff.vbproj
+	dotnet build -nologo -v q AutoLogOff/src/AutoLogOff.vbproj
 	dotnet build -nologo -v q examples/LsaPolicies/LsaPoliciesExample.vbproj
 
 $(BUILD)/lib%.so: stubs/winapi.c
